@@ -1,0 +1,50 @@
+Imports Microsoft.Xna.Framework
+Imports Microsoft.Xna.Framework.Audio
+Imports Microsoft.Xna.Framework.Content
+Imports Microsoft.Xna.Framework.GamerServices
+Imports Microsoft.Xna.Framework.Graphics
+Imports Microsoft.Xna.Framework.Input
+Imports Microsoft.Xna.Framework.Input.Touch
+Imports Microsoft.Xna.Framework.Media
+Imports Microsoft.Devices
+''' <summary>
+''' A smoke puff moving at constant velocity. There is no constructor, so the caller must set every
+''' field.
+''' </summary>
+Public Class SmokeClass
+
+    ' Public position and velocity.
+    Public texture As Texture2D
+    Dim Fire As Texture2D
+    Public Position As Vector2
+    Public origin As Vector2
+    Public velocity As Vector2
+    Public scale As Int64
+    Public life As Int64
+
+    Public Sub Update()
+
+        Me.Position.X += Me.velocity.X
+        Me.Position.Y += Me.velocity.Y
+
+        ' Life counts down to 0 and stops. The puff keeps moving after that but is no longer
+        ' drawn.
+        If life > 0 Then
+            life -= 1
+        End If
+    End Sub
+
+    Public Sub Draw(ByVal batch As SpriteBatch)
+
+        batch.Begin()
+
+        If life > 0 Then
+            batch.Draw(texture, Position, Nothing, Color.White, 0, origin, scale, SpriteEffects.None, 0)
+        End If
+
+        batch.End()
+
+    End Sub
+
+
+End Class
