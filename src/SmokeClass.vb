@@ -8,8 +8,7 @@ Imports Microsoft.Xna.Framework.Input.Touch
 Imports Microsoft.Xna.Framework.Media
 Imports Microsoft.Devices
 ''' <summary>
-''' A smoke puff moving at constant velocity. There is no constructor, so the caller must set every
-''' field.
+''' A smoke puff moving at constant velocity.
 ''' </summary>
 Public Class SmokeClass
 
@@ -21,6 +20,14 @@ Public Class SmokeClass
     Public velocity As Vector2
     Public scale As Int64
     Public life As Int64
+
+    Public Sub New(ByVal texture As Texture2D, ByVal Position As Vector2, ByVal velocity As Vector2, ByVal scale As Int64, ByVal life As Int64)
+        Me.texture = texture
+        Me.Position = Position
+        Me.velocity = velocity
+        Me.scale = scale
+        Me.life = life
+    End Sub
 
     Public Sub Update()
 
