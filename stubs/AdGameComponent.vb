@@ -1,6 +1,5 @@
 ' Stand-in for the phone ad service's XNA component (Microsoft.Advertising.Mobile.Xna): it is
 ' created and added to the game like the real one, but fetches and shows no ad.
-Imports Microsoft.Xna.Framework
 
 Namespace Microsoft.Advertising.Mobile.Xna
 

@@ -2,11 +2,6 @@
 ' left mouse button's press, hold and release become one touch's Pressed, Moved and Released, and
 ' one press of Escape is the Back button pressed for exactly one frame, as the phone reports it.
 ' Touch and PressBack offer the same two inputs to a caller.
-Imports System.Reflection
-Imports System.Runtime.InteropServices
-Imports Microsoft.Xna.Framework
-Imports Microsoft.Xna.Framework.Input
-Imports Microsoft.Xna.Framework.Input.Touch
 
 Public Class PhoneInput
     Inherits GameComponent
