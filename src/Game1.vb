@@ -583,7 +583,9 @@ Public Class Game1
                     If BulletTimer = 0 Then
                         BulletArray.Add(New BulletClass(BulletTexture, JET.Position, New Vector2(JET.velocity.X, JET.velocity.Y), New Vector2(0, 0), 1, 2, HoleTexture, JET.Angle, True))
                         BulletTimer = 15
-                        BulletSound.Play()
+                        If SoundEnabled = True Then
+                            BulletSound.Play()
+                        End If
                     End If
                 ElseIf SoundClicked(ts(touchIndex).Position.X, ts(touchIndex).Position.Y) Then
 
