@@ -60,6 +60,9 @@ Public Class Game1
     Private sfont As SpriteFont
     Private Segoe As SpriteFont
     Private touching As Boolean
+    ' Back as the last frame saw it. The phone reports Back for as long as it is held, so only a
+    ' new press acts.
+    Private BackHeld As Boolean
     Private Alive As Boolean
     Private GroundLevel As Single
     Private angle As Double
@@ -253,6 +256,7 @@ Public Class Game1
             Case "Main"
                 MainUpdate()
         End Select
+        BackHeld = GamePad.GetState(PlayerIndex.One).Buttons.Back = ButtonState.Pressed
 
         MyBase.Update(gameTime)
     End Sub
@@ -457,7 +461,7 @@ Public Class Game1
             If Lives = 0 Then
                 Dim state As GamePadState = GamePad.GetState(PlayerIndex.One)
                 Dim buttons As GamePadButtons = state.Buttons
-                If (buttons.Back = ButtonState.Pressed) Then
+                If (buttons.Back = ButtonState.Pressed) And Not BackHeld Then
                     NewGame()
                 End If
             End If
@@ -556,7 +560,7 @@ Public Class Game1
         Dim i As Integer = 0
         Dim state As GamePadState = GamePad.GetState(PlayerIndex.One)
         Dim buttons As GamePadButtons = state.Buttons
-        If (buttons.Back = ButtonState.Pressed) And Lives > 0 Then
+        If (buttons.Back = ButtonState.Pressed) And Lives > 0 And Not BackHeld Then
             MenuState = "Main"
         End If
 
@@ -633,7 +637,7 @@ Public Class Game1
         Dim ts As TouchCollection = TouchPanel.GetState()
         Dim state As GamePadState = GamePad.GetState(PlayerIndex.One)
         Dim buttons As GamePadButtons = state.Buttons
-        If (buttons.Back = ButtonState.Pressed) Then
+        If (buttons.Back = ButtonState.Pressed) And Not BackHeld Then
             Me.Exit()
         End If
         If touching = False And ts.Count > 0 Then

@@ -154,21 +154,24 @@ Public Class JobTests
     <Fact>
     Public Sub BackOnGameOverStartsANewGame()
         Player.ClearScores()
-        Player.Play(Iterator Function(pl)
+        Assert.True(Player.Play(Iterator Function(pl)
                         For Each f In pl.NewGame() : Yield f : Next
                         For Each f In pl.GameOver() : Yield f : Next
-                        pl.Input.PressBack()
-                        Yield 0
+                        ' Back is held for three frames, as a finger holds it.
+                        For Held As Integer = 1 To 3
+                            pl.Input.PressBack()
+                            Yield 0
+                        Next
                         Yield 0
                         Assert.Equal("Game", pl.Read(Of String)("MenuState"))
                         Assert.Equal(2, pl.Read(Of Integer)("Lives"))
                         Assert.Equal(1, pl.Read(Of Levels.Level)("CurrentLevel").Number)
-                    End Function)
+                    End Function).Finished)
     End Sub
 
     <Fact>
     Public Sub BackWhilePlayingPausesAndResumeGoesOn()
-        Player.Play(Iterator Function(pl)
+        Assert.True(Player.Play(Iterator Function(pl)
                         For Each f In pl.NewGameUnderNoFire() : Yield f : Next
                         For Each f In pl.BombBunker() : Yield f : Next
                         pl.Input.PressBack()
@@ -185,7 +188,18 @@ Public Class JobTests
                         Assert.Equal(Lives, pl.Read(Of Integer)("Lives"))
                         Assert.True(Bunkers(0).Destroyed)
                         Assert.Same(Bunkers, pl.Read(Of List(Of BuildingClass))("BuildingArray"))
-                    End Function)
+
+                        ' Back held for three frames pauses, and the menu does not take it as a
+                        ' second press.
+                        pl.Input.Touch(New Vector2(400, 130), TouchLocationState.Released)
+                        Yield 0
+                        For Held As Integer = 1 To 3
+                            pl.Input.PressBack()
+                            Yield 0
+                        Next
+                        Yield 0
+                        Assert.Equal("Main", pl.Read(Of String)("MenuState"))
+                    End Function).Finished)
     End Sub
 
     <Fact>
