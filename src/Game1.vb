@@ -289,8 +289,9 @@ Public Class Game1
             For Each Bomb As BombClass In BombArray
                 If Bomb.State = 1 Then
                     ' Hits test only X, against the 50 px span starting at the target's left edge.
-                    ' Height is not checked, and the bomb only needs State 1.
-                    If (Bomb.Position.X > AA.Position.X) And (Bomb.Position.X < (AA.Position.X + 50)) Then
+                    ' Height is not checked, and the bomb only needs State 1 and a target not yet
+                    ' destroyed.
+                    If (Bomb.Position.X > AA.Position.X) And (Bomb.Position.X < (AA.Position.X + 50)) And Not AA.Destroyed Then
                         AA.Destroyed = True
                         SmokeArray.Add(New SmokeClass(SmokeTexture, AA.Position, New Vector2(0, -1), 1, 30))
                         Score = Score + (1800 - LevelTime)
@@ -302,7 +303,7 @@ Public Class Game1
             Next
             For Each Bullet As BulletClass In BulletArray
                 If Bullet.State = 1 Then
-                    If (Bullet.Position.X > AA.Position.X) And (Bullet.Position.X < (AA.Position.X + 50)) Then
+                    If (Bullet.Position.X > AA.Position.X) And (Bullet.Position.X < (AA.Position.X + 50)) And Not AA.Destroyed Then
                         AA.Destroyed = True
                         SmokeArray.Add(New SmokeClass(SmokeTexture, AA.Position, New Vector2(0, -1), 1, 30))
                         Score = Score + (1800 - LevelTime)
@@ -323,7 +324,7 @@ Public Class Game1
         For Each How As HowClass In HowArray
             For Each Bomb As BombClass In BombArray
                 If Bomb.State = 1 Then
-                    If (Bomb.Position.X > How.Position.X) And (Bomb.Position.X < (How.Position.X + 50)) Then
+                    If (Bomb.Position.X > How.Position.X) And (Bomb.Position.X < (How.Position.X + 50)) And Not How.Destroyed Then
                         How.Destroyed = True
                         SmokeArray.Add(New SmokeClass(SmokeTexture, How.Position, New Vector2(0, -1), 1, 30))
                         Score = Score + (1800 - LevelTime)
@@ -335,7 +336,7 @@ Public Class Game1
             Next
             For Each Bullet As BulletClass In BulletArray
                 If Bullet.State = 1 Then
-                    If (Bullet.Position.X > How.Position.X) And (Bullet.Position.X < (How.Position.X + 50)) Then
+                    If (Bullet.Position.X > How.Position.X) And (Bullet.Position.X < (How.Position.X + 50)) And Not How.Destroyed Then
                         How.Destroyed = True
                         SmokeArray.Add(New SmokeClass(SmokeTexture, How.Position, New Vector2(0, -1), 1, 30))
                         Score = Score + (1800 - LevelTime)
@@ -357,7 +358,7 @@ Public Class Game1
         For Each Building As BuildingClass In BuildingArray
             For Each Bomb As BombClass In BombArray
                 If Bomb.State = 1 Then
-                    If (Bomb.Position.X > Building.Position.X) And (Bomb.Position.X < (Building.Position.X + 50)) Then
+                    If (Bomb.Position.X > Building.Position.X) And (Bomb.Position.X < (Building.Position.X + 50)) And Not Building.Destroyed Then
                         Building.Destroyed = True
                         SmokeArray.Add(New SmokeClass(SmokeTexture, Building.Position, New Vector2(0, -1), 1, 30))
                         Score = Score + (1800 - LevelTime)

@@ -62,11 +62,13 @@ Public Class JobTests
     Public Sub BombDestroysTheTargetItLandsOn()
         Player.Play(Iterator Function(pl)
                         For Each f In pl.NewGameUnderNoFire() : Yield f : Next
-                        For Each f In pl.BombBunker() : Yield f : Next
-                        ' The knocked-out howitzer still counts when the bomb lands on it too.
-                        Dim Award As Integer = 1800 - pl.Read(Of Integer)("LevelTime")
-                        Assert.Contains(pl.Read(Of Integer)("Score"), {Award, 2 * Award})
+                        ' The knocked-out howitzer waits under the bunker, and is not hit again.
                         Dim Bunker As BuildingClass = pl.Read(Of List(Of BuildingClass))("BuildingArray")(0)
+                        Dim How As HowClass = pl.Read(Of List(Of HowClass))("HowArray")(0)
+                        How.Position.X = Bunker.Position.X
+                        How.velocity = Vector2.Zero
+                        For Each f In pl.BombBunker() : Yield f : Next
+                        Assert.Equal(1800 - pl.Read(Of Integer)("LevelTime"), pl.Read(Of Integer)("Score"))
                         Assert.Single(pl.Read(Of List(Of SmokeClass))("SmokeArray"), Function(s) s.Position.X = Bunker.Position.X)
                     End Function)
     End Sub
