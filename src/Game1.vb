@@ -642,6 +642,7 @@ Public Class Game1
             Me.Exit()
         End If
         If touching = False And ts.Count > 0 Then
+            touching = True
             ' Only the first touch is tested against the menu buttons.
             If TouchedIn(ts(0).Position, New Rectangle(250, 80, 300, 100)) Then
                 ' Resuming keeps the current level and enemies. Only a game with score 0 is reset.
