@@ -69,7 +69,7 @@ Public Class BombClass
             ElseIf State = 2 Then
                 If Decay > 0 Then
                     Decay -= 1
-                    VibrateController.Default.Start(New TimeSpan(100))
+                    VibrateController.Default.Start(TimeSpan.FromMilliseconds(100))
                 End If
             End If
         End If
