@@ -21,6 +21,8 @@ Public Class AAClass
     Public Destroyed As Boolean
     Public Shooting As Boolean
     Private SecondsToShoot As Integer
+    ' One generator for every gun, so that guns firing in the same frame still draw different waits.
+    Private Shared rand As New Random
     Public Sub New(ByVal texture As Texture2D, ByVal Position As Vector2, ByVal velocity As Vector2, ByVal origin As Vector2, ByVal scale As Int64, ByVal speed As Double, ByVal FireTexture As Texture2D, ByVal angle As Double)
         Me.texture = texture
         Me.Position = Position
@@ -35,7 +37,6 @@ Public Class AAClass
     End Sub
 
     Public Sub Update()
-        Dim rand As New Random
         Position.X = Position.X + velocity.X
         Position.Y = Position.Y + velocity.Y
         If Not Destroyed Then

@@ -27,6 +27,8 @@ Public Class HowClass
     Public Shooting As Boolean
 
     Dim SecondsToShoot As Integer
+    ' One generator for every gun, so that guns firing in the same frame still draw different waits.
+    Shared R As New Random
 
     Public Sub New(ByVal texture As Texture2D, ByVal Position As Vector2, ByVal velocity As Vector2, ByVal origin As Vector2, ByVal scale As Int64, ByVal speed As Double, ByVal FireTexture As Texture2D, ByVal angle As Double)
         Me.texture = texture
@@ -43,7 +45,6 @@ Public Class HowClass
     End Sub
 
     Public Sub Update()
-        Dim R As New Random
 
         ' Reaching the 100 to 700 band marks the gun as in play, which switches on the tighter 0
         ' to 800 bounce below.
