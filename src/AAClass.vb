@@ -59,8 +59,6 @@ Public Class AAClass
     Public Sub Draw(ByVal batch As SpriteBatch)
         ' Each Draw opens and closes its own batch, so callers must not already have one begun.
         batch.Begin()
-        Dim rotation As Double
-        rotation = MathHelper.Pi * 2
         If Destroyed = False Then
 
 

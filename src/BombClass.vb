@@ -78,8 +78,6 @@ Public Class BombClass
 
     Public Sub Draw(ByVal batch As SpriteBatch)
         batch.Begin()
-        Dim rotation As Double
-        rotation = MathHelper.Pi * 2
         If Decay > 0 Then
             batch.Draw(texture, Position, Nothing, Color.White, MathHelper.ToRadians(Angle), origin, scale, SpriteEffects.None, 0)
         End If

@@ -40,8 +40,6 @@ Public Class BuildingClass
     Public Sub Draw(ByVal batch As SpriteBatch)
         ' Each Draw has its own Begin and End pair, so no batch may already be begun.
         batch.Begin()
-        Dim rotation As Double
-        rotation = MathHelper.Pi * 2
         If Destroyed = False Then
 
 

@@ -61,8 +61,6 @@ Public Class BulletClass
 
     Public Sub Draw(ByVal batch As SpriteBatch)
         batch.Begin()
-        Dim rotation As Double
-        rotation = MathHelper.Pi * 2
 
         ' Drawn in every state, including after State reaches 2.
         batch.Draw(texture, Position, Nothing, Color.White, MathHelper.ToRadians(Angle), origin, scale, SpriteEffects.None, 0)

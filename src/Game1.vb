@@ -507,7 +507,6 @@ Public Class Game1
         For Each Smoke As SmokeClass In SmokeArray
             Smoke.Draw(spriteBatch)
         Next
-        Dim Pi As Double = MathHelper.Pi * 2
 
         spriteBatch.Begin()
 
