@@ -82,14 +82,11 @@ Public Class JetClass
 
         If Me.Position.X > 800 Or Me.Position.X < 0 Then
             Me.velocity.X = -Me.velocity.X
-            Dim postvelocity As Boolean
-            postvelocity = True
-            ' postvelocity is always True, so these reduce to the range tests. The angle is
-            ' mirrored about the vertical: 30 becomes 150, and -30 becomes -150.
-            If postvelocity = (Angle >= 0 And Angle <= 180) Then
+            ' The angle is mirrored about the vertical: 30 becomes 150, and -30 becomes -150.
+            If Angle >= 0 And Angle <= 180 Then
                 Angle = 180 - Angle
 
-            ElseIf postvelocity = (Angle < 0 And Angle > -180) Then
+            ElseIf Angle < 0 And Angle > -180 Then
 
                 Angle = -180 - Angle
             End If
