@@ -209,7 +209,7 @@ Public Class Game1
             Do
                 ' Next(0, 750) yields 0 to 749, which keeps a 50 px wide target inside the 800 px
                 ' screen.
-                X = rando.[Next](0, 750)
+                X = rando.Next(0, 750)
                 PositionFree = True
                 For counting2 = 0 To VectorArrayCount
                     If (X > TakenPositions(counting2) - 50) And (X < TakenPositions(counting2) + 50) Then
@@ -225,7 +225,7 @@ Public Class Game1
 
         For counting = 1 To CurrentLevel.Bunker
             Do
-                X = rando.[Next](0, 750)
+                X = rando.Next(0, 750)
                 PositionFree = True
                 For counting2 = 0 To VectorArrayCount
                     If (X > TakenPositions(counting2) - 50) And (X < TakenPositions(counting2) + 50) Then
@@ -242,7 +242,7 @@ Public Class Game1
         For counting = 1 To CurrentLevel.How
             ' The range is -1000 to 1799, so most howitzers start off screen and drive in at 2 px
             ' per frame.
-            X = rando.[Next](0, 2800) - 1000
+            X = rando.Next(0, 2800) - 1000
             HowArray.Add(New HowClass(HowTexture, New Vector2(X, 330), New Vector2(2, 0), New Vector2(0, 0), 1, 0, FireTexture, 0))
         Next
 
