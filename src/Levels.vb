@@ -2,7 +2,7 @@ Imports Microsoft.Xna.Framework.Graphics
 
 Module Levels
     ''' <summary>
-    ''' Counts of anti-aircraft sites, How objects and bunkers placed in one level.
+    ''' Counts of anti-aircraft guns, howitzers and bunkers placed in one level.
     ''' </summary>
     Public Structure Level
         Dim Number As Integer
